@@ -20,7 +20,7 @@ namespace Advantech.WinCE.Driver
         private int m_TimeOut;
         private int m_ChipTipe;
 
-        [DllImport("Coredll.dll")]
+        [DllImport("coredll.dll")]
         static extern bool DeviceIoControl(IntPtr hDevice, UInt32 dwIoControlCode, IntPtr lpInBuffer, UInt32 nInBufferSize, [Out] IntPtr lpOutBuffer, UInt32 nOutBufferSize, ref UInt32 lpBytesReturned, IntPtr lpOverlapped);
 
         // Gets the Parameter value specified by iParamType

@@ -35,9 +35,9 @@ Partial Public Class WDTForm
 
         m_Watchdog = New Watchdog
         m_Watchdog.OpenDevice("WDT1:")
-        ' A failed open leaves the handle at -1, and the form then stays without any timeout
+        ' A failed open leaves the handle at IntPtr.Zero, and the form then stays without any timeout
         ' items.
-        If (m_Watchdog.handle).ToInt32() = INVALID_HANDLE_VALUE Then
+        If m_Watchdog.handle = IntPtr.Zero Then
             MessageBox.Show("Open Device Error")
             Exit Sub
         End If

@@ -20,6 +20,11 @@ static int env_int(const char *name)
     return value ? atoi(value) : 0;
 }
 
+static int is_open(intptr_t handle)
+{
+    return handle >= 1 && handle <= MAX_HANDLES && open_handles[handle];
+}
+
 intptr_t CreateFileW(const char *lpFileName, uint32_t dwDesiredAccess, uint32_t dwShareMode,
                      void *lpSecurityAttributes, uint32_t dwCreationDisposition,
                      uint32_t dwFlagsAndAttributes, void *hTemplateFile)
@@ -35,7 +40,7 @@ intptr_t CreateFileW(const char *lpFileName, uint32_t dwDesiredAccess, uint32_t 
 
 int CloseHandle(intptr_t hObject)
 {
-    if (hObject < 1 || hObject > MAX_HANDLES || !open_handles[hObject])
+    if (!is_open(hObject))
         return 0;
     open_handles[hObject] = 0;
     return 1;
@@ -44,14 +49,15 @@ int CloseHandle(intptr_t hObject)
 /* The IOCTL codes of WDTCTL.cs: CTL_CODE(FILE_DEVICE_UNKNOWN, 0x900 + n, METHOD_BUFFERED, FILE_ANY_ACCESS). */
 enum { WDT_ENABLE, WDT_DISABLE, WDT_STROBE, WDT_GET_TIMEOUT, WDT_SET_TIMEOUT, WDT_REBOOT,
        WDT_GET_CHIPSET_TYPE, WDT_GET_ENABLE_STATUS, WDT_GET_REBOOT_STATUS };
+static const char *const read_names[] = { [WDT_GET_TIMEOUT] = "timeout", [WDT_GET_CHIPSET_TYPE] = "chip type",
+    [WDT_GET_ENABLE_STATUS] = "enable status", [WDT_GET_REBOOT_STATUS] = "reboot status" };
 
 int DeviceIoControl(intptr_t hDevice, uint32_t dwIoControlCode, void *lpInBuffer, uint32_t nInBufferSize,
                     void *lpOutBuffer, uint32_t nOutBufferSize, uint32_t *lpBytesReturned, void *lpOverlapped)
 {
     uint32_t request = (dwIoControlCode - ((0x22u << 16) | (0x900u << 2))) >> 2;
     int32_t result;
-    if (hDevice < 1 || hDevice > MAX_HANDLES || !open_handles[hDevice]
-        || (dwIoControlCode & 3) || request > WDT_GET_REBOOT_STATUS)
+    if (!is_open(hDevice) || (dwIoControlCode & 3) || request > WDT_GET_REBOOT_STATUS)
         return 0;
     switch (request) {
     case WDT_ENABLE: enabled = 1; fprintf(stderr, "WDT1: enabled\n"); return 1;
@@ -73,8 +79,6 @@ int DeviceIoControl(intptr_t hDevice, uint32_t dwIoControlCode, void *lpInBuffer
         return 0;
     memcpy(lpOutBuffer, &result, 4);
     *lpBytesReturned = 4;
-    fprintf(stderr, "WDT1: read %s = %d\n", request == WDT_GET_TIMEOUT ? "timeout"
-            : request == WDT_GET_CHIPSET_TYPE ? "chip type"
-            : request == WDT_GET_ENABLE_STATUS ? "enable status" : "reboot status", result);
+    fprintf(stderr, "WDT1: read %s = %d\n", read_names[request], result);
     return 1;
 }

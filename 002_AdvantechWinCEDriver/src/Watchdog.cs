@@ -27,7 +27,7 @@ namespace Advantech.WinCE.Driver
         private Boolean GetParam(int iParamType, ref int iGetVal)
         {
             Boolean lbRetVal = false;
-            if (this.handle != (IntPtr)INVALID_HANDLE_VALUE)
+            if (this.handle != IntPtr.Zero)
             {
                 UInt32 dwBytesReturned = 0;
                 int nTempData = 0;
@@ -70,7 +70,7 @@ namespace Advantech.WinCE.Driver
         private Boolean SetParam(int iParamType, Int32 iSetVal)
         {
             Boolean lbRetVal = false;
-            if (this.handle != (IntPtr)INVALID_HANDLE_VALUE)
+            if (this.handle != IntPtr.Zero)
             {
                 UInt32 dwBytesReturned = 0;
                 int nTempData = 0;
@@ -230,7 +230,7 @@ namespace Advantech.WinCE.Driver
         {
             Boolean lbRetVal = false;
             UInt32 dwBytesReturned = 0;
-            if (this.handle != (IntPtr)INVALID_HANDLE_VALUE)
+            if (this.handle != IntPtr.Zero)
             {
                 lbRetVal = DeviceIoControl(this.handle, WDTCTL.IOCTL_WDT_STROBE, IntPtr.Zero, 0, IntPtr.Zero, 0, ref dwBytesReturned, IntPtr.Zero);
             }
@@ -245,7 +245,7 @@ namespace Advantech.WinCE.Driver
         {
             Boolean lbRetVal = false;
             UInt32 dwBytesReturned = 0;
-            if (this.handle != (IntPtr)INVALID_HANDLE_VALUE)
+            if (this.handle != IntPtr.Zero)
             {
                 lbRetVal = DeviceIoControl(this.handle, WDTCTL.IOCTL_WDT_REBOOT, IntPtr.Zero, 0, IntPtr.Zero, 0, ref dwBytesReturned, IntPtr.Zero);
             }

@@ -12,7 +12,6 @@ namespace Advantech.WinCE.Driver
         internal const int WDT_PARAM_ENABLE = 2; 	// Parameter Type = Timer Enable
         internal const int WDT_PARAM_DISABLE = 3; 	// Parameter Type = Timer Disable - Write Only
         internal const int WDT_PARAM_REBOOT = 4; 	// Parameter Type = Timer Reboot - Read Only
-        internal const int INVALID_HANDLE_VALUE = -1;
 
 
         private bool m_Enable;

@@ -22,7 +22,6 @@ Partial Public Class WDTForm
     Const WDT_CHIPSET_TYPE_F75111R As Integer = 6
     Const WDT_CHIPSET_TYPE_XSC As Integer = 7
     Const WDT_CHIPSET_TYPE_SCH311X As Integer = 8
-    Const INVALID_HANDLE_VALUE As Integer = -1
 
     Private IniStatus As Boolean
     Private m_Watchdog As Watchdog

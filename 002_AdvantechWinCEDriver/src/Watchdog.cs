@@ -17,7 +17,7 @@ namespace Advantech.WinCE.Driver
         private bool m_Enable;
         private bool m_Reboot;
         private int m_TimeOut;
-        private int m_ChipTipe;
+        private int m_ChipType;
 
         [DllImport("coredll.dll")]
         static extern bool DeviceIoControl(IntPtr hDevice, UInt32 dwIoControlCode, IntPtr lpInBuffer, UInt32 nInBufferSize, [Out] IntPtr lpOutBuffer, UInt32 nOutBufferSize, ref UInt32 lpBytesReturned, IntPtr lpOverlapped);
@@ -111,7 +111,7 @@ namespace Advantech.WinCE.Driver
         public Watchdog()
         {
             m_TimeOut = 0;
-            m_ChipTipe = 0;
+            m_ChipType = 0;
             m_Enable = false;
             m_Reboot = false;
         }
@@ -150,9 +150,9 @@ namespace Advantech.WinCE.Driver
                 int val = 0;
                 if (GetParam(WDT_PARAM_CHIPTYPE, ref val))
                 {
-                    m_ChipTipe = val;
+                    m_ChipType = val;
                 }
-                return m_ChipTipe;
+                return m_ChipType;
             }
         }
 

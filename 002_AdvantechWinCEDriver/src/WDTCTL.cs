@@ -13,7 +13,7 @@ namespace Advantech.WinCE.Driver
             return (((DeviceType) << 16) | ((Access) << 14) | ((Function) << 2) | (Method));
         }
 
-        #region ""    Definition IOCTRL - Watch dog related """
+        #region "Definition IOCTRL - Watch dog related"
         public static UInt32 IOCTL_WDT_ENABLE = CTL_CODE(FILE_DEVICE_UNKNOWN, 0x900, METHOD_BUFFERED, FILE_ANY_ACCESS);
         //Use to enable the timer
         public static UInt32 IOCTL_WDT_DISABLE = CTL_CODE(FILE_DEVICE_UNKNOWN, 0x901, METHOD_BUFFERED, FILE_ANY_ACCESS);

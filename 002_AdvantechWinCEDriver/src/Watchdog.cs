@@ -5,7 +5,7 @@ namespace Advantech.WinCE.Driver
 {
     public class Watchdog : CEDevice
     {
-        #region  ""   Private Area """
+        #region "Private Area"
 
         internal const int WDT_PARAM_TIMEOUT = 0; 	// Parameter Type = Timeout
         internal const int WDT_PARAM_CHIPTYPE = 1; // Parameter Type = Chip set type - Read Only
@@ -107,7 +107,7 @@ namespace Advantech.WinCE.Driver
 
         #endregion
 
-        #region  ""   Public Area """
+        #region "Public Area"
         public Watchdog()
         {
             m_TimeOut = 0;

@@ -55,7 +55,7 @@ namespace Advantech.WinCE.Driver
                 try
                 {
                     lbRetVal = DeviceIoControl(this.handle, dwioctrl, IntPtr.Zero, 0, nTempBuffer, (UInt32)Marshal.SizeOf(nTempData), ref dwBytesReturned, IntPtr.Zero);
-                    iGetVal = (int)Marshal.ReadInt32(nTempBuffer);
+                    iGetVal = Marshal.ReadInt32(nTempBuffer);
                 }
                 finally
                 {
